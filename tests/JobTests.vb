@@ -44,12 +44,9 @@ Public Class JobTests
 
     <Fact>
     Public Sub CreatedTableHasItsColumnsAndUniquePrimaryKey()
-        Dim Rs = Db.OpenADOSchemaColums(Conn, "T")
-        Assert.Equal({"Id", "Name", "Flag"}, Column(Rs, "COLUMN_NAME"))
-        Rs = Db.OpenADOSchemaColums(Conn, "T")
-        Assert.Equal(New Object() {202L, 202L, 11L}, Column(Rs, "DATA_TYPE"))
-        Rs = Db.OpenADOSchemaColums(Conn, "T")
-        Assert.Equal(New Object() {1L, 1L, 0L}, Column(Rs, "IS_NULLABLE"))
+        Assert.Equal({"Id", "Name", "Flag"}, Column(Db.OpenADOSchemaColums(Conn, "T"), "COLUMN_NAME"))
+        Assert.Equal(New Object() {202L, 202L, 11L}, Column(Db.OpenADOSchemaColums(Conn, "T"), "DATA_TYPE"))
+        Assert.Equal(New Object() {1L, 1L, 0L}, Column(Db.OpenADOSchemaColums(Conn, "T"), "IS_NULLABLE"))
         Assert.ThrowsAny(Of Exception)(Sub() Conn.Execute("INSERT INTO T VALUES ('a', NULL, False)"))
     End Sub
 
