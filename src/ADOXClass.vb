@@ -52,7 +52,7 @@ Imports ADOX
         ' is created. Columns of type 11 keep their default attributes.
         For i = 0 To ADOXTable.Columns.Count - 1
             If ADOXTable.Columns(i).Type <> 11 Then
-                ADOXTable.Columns(i).Attributes = ColumnAttributesEnum.adColFixed + ColumnAttributesEnum.adColNullable
+                ADOXTable.Columns(i).Attributes = ColumnAttributesEnum.adColNullable
             End If
         Next i
         ADOXCat.Tables.Append(ADOXTable)

@@ -67,7 +67,7 @@ Namespace ADODB
                 Return New Recordset(Reader(Tables & " AND ($3 IS NULL OR upper(type) = $3) ORDER BY name", Restrictions))
             End If
             Return New Recordset(Reader("SELECT TABLE_CATALOG, TABLE_SCHEMA, TABLE_NAME, p.name COLUMN_NAME, p.cid + 1 ORDINAL_POSITION, NOT p.""notnull"" IS_NULLABLE, " &
-                "CASE WHEN p.type = 'INTEGER' THEN 3 WHEN p.type = 'BIT' THEN 11 WHEN p.type LIKE 'VARCHAR%' THEN 202 END DATA_TYPE, " &
+                "CASE WHEN p.type = 'INTEGER' THEN 3 WHEN p.type = 'BIT' THEN 11 WHEN p.type LIKE 'VARCHAR%' THEN 202 WHEN p.type LIKE 'CHAR%' THEN 130 END DATA_TYPE, " &
                 "NULLIF(CAST(substr(p.type, instr(p.type, '(') + 1) AS INTEGER), 0) CHARACTER_MAXIMUM_LENGTH " &
                 "FROM (" & Tables & ") t, pragma_table_info(t.TABLE_NAME) p ORDER BY TABLE_NAME, p.cid", Restrictions))
         End Function

@@ -37,6 +37,13 @@ Namespace ADOX
         Public Sub Append(Item As Table)
             Item.Connection = Catalog.ActiveConnection
             Item.Connection.Execute("CREATE TABLE " & Quote(Item.Name) & " (" & String.Join(", ", Item.Columns.Select(Function(c) c.Definition())) & ")")
+            ' Jet pads the values of a fixed-length text column with spaces to its length.
+            Dim Pad = String.Join(", ", Item.Columns.Where(Function(c) c.Type = DataTypeEnum.adVarWChar AndAlso (c.Attributes And ColumnAttributesEnum.adColFixed) <> 0).Select(Function(c) Quote(c.Name) & " = " & Quote(c.Name) & " || substr('" & Space(c.DefinedSize) & "', length(" & Quote(c.Name) & ") + 1)"))
+            If Pad <> "" Then
+                For Each Change In {"INSERT", "UPDATE"}
+                    Item.Connection.Execute("CREATE TRIGGER " & Quote(Item.Name & "." & Change) & " AFTER " & Change & " ON " & Quote(Item.Name) & " BEGIN UPDATE " & Quote(Item.Name) & " SET " & Pad & " WHERE rowid = NEW.rowid; END")
+                Next
+            End If
         End Sub
     End Class
 
@@ -46,13 +53,13 @@ Namespace ADOX
         Public Property DefinedSize As Integer
         Public Property Attributes As ColumnAttributesEnum
 
-        ' ADODB's OpenSchema reads the ADO type back from these SQL types. A column without
-        ' adColNullable is NOT NULL, as in Jet.
+        ' ADODB's OpenSchema reads the ADO type back from these SQL types; adColFixed makes a text
+        ' column fixed-length (CHAR). A column without adColNullable is NOT NULL, as in Jet.
         Friend Function Definition() As String
             Select Case Type
                 Case DataTypeEnum.adInteger : Definition = "INTEGER"
                 Case DataTypeEnum.adBoolean : Definition = "BIT"
-                Case DataTypeEnum.adVarWChar : Definition = "VARCHAR(" & DefinedSize & ")"
+                Case DataTypeEnum.adVarWChar : Definition = If((Attributes And ColumnAttributesEnum.adColFixed) = 0, "VARCHAR(", "CHAR(") & DefinedSize & ")"
                 Case Else : Throw New NotSupportedException("The ADOX stand-in has no type " & Type)
             End Select
             Return Quote(Name) & " " & Definition & If((Attributes And ColumnAttributesEnum.adColNullable) = 0, " NOT NULL", "")

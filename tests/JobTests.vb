@@ -47,6 +47,7 @@ Public Class JobTests
         Assert.Equal({"Id", "Name", "Flag"}, Column(Db.OpenADOSchemaColums(Conn, "T"), "COLUMN_NAME"))
         Assert.Equal(New Object() {202L, 202L, 11L}, Column(Db.OpenADOSchemaColums(Conn, "T"), "DATA_TYPE"))
         Assert.Equal(New Object() {1L, 1L, 0L}, Column(Db.OpenADOSchemaColums(Conn, "T"), "IS_NULLABLE"))
+        Assert.Equal({"a", "b"}, Column(Conn.Execute("SELECT Id FROM T ORDER BY Id"), "Id"))
         Assert.ThrowsAny(Of Exception)(Sub() Conn.Execute("INSERT INTO T VALUES ('a', NULL, False)"))
     End Sub
 
