@@ -49,9 +49,9 @@ Imports ADOX
         Dim i As Integer
 
         ' Attributes must be set before the append below, because they take effect when the table
-        ' is created. Columns of type 11 keep their default attributes.
+        ' is created. Boolean columns keep their default attributes.
         For i = 0 To ADOXTable.Columns.Count - 1
-            If ADOXTable.Columns(i).Type <> 11 Then
+            If ADOXTable.Columns(i).Type <> ADOX.DataTypeEnum.adBoolean Then
                 ADOXTable.Columns(i).Attributes = ColumnAttributesEnum.adColNullable
             End If
         Next i
